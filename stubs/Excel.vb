@@ -132,7 +132,8 @@ Namespace Microsoft.Office.Interop.Excel
             If Cells.Count = 0 Then Return Nothing
             If Sign < 0 Then Cells.Reverse()
             ' The first cell past After in the search direction, else the first one after wrapping round.
-            Dim Index As Integer = Cells.FindIndex(Function(Cell) Sign * OrderKey(Cell).CompareTo(OrderKey((After.Row, After.Column))) > 0)
+            Dim AfterKey = OrderKey((After.Row, After.Column))
+            Dim Index As Integer = Cells.FindIndex(Function(Cell) Sign * OrderKey(Cell).CompareTo(AfterKey) > 0)
             Dim Hit = Cells(Math.Max(Index, 0))
             Return New Range(mSheet, Hit.Row, Hit.Column)
         End Function

@@ -38,8 +38,9 @@ Public Class ExcelResxTests
         Using Timer As New Timer With {.Interval = 100, .Enabled = True}
             AddHandler Timer.Tick, Sub()
                                        Shown = System.Windows.Forms.Application.OpenForms.Cast(Of Form).LastOrDefault()
-                                       Shown?.Close()
-                                       If Shown IsNot Nothing Then Timer.Stop()
+                                       If Shown Is Nothing Then Return
+                                       Timer.Stop()
+                                       Shown.Close()
                                    End Sub
             Show()
         End Using
