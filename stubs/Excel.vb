@@ -97,15 +97,24 @@ Namespace Microsoft.Office.Interop.Excel
             Me.Column = Column
         End Sub
 
-        ''' <summary>Reads the cell at row and column as a Range; writing stores its value, and an empty value clears it.</summary>
+        ''' <summary>
+        ''' Reads the cell at row and column as a Range; writing stores its value, and an empty value
+        ''' clears it. As in Excel, a string that reads as a number is stored as that number, and a
+        ''' leading apostrophe keeps the rest of the string as text.
+        ''' </summary>
         Default Public Property Item(ByVal RowIndex As Integer, ByVal ColumnIndex As Integer) As Object
             Get
                 Return New Range(mSheet, Row + RowIndex - 1, Column + ColumnIndex - 1)
             End Get
             Set(ByVal Value As Object)
                 Dim Key = (Row + RowIndex - 1, Column + ColumnIndex - 1)
+                Dim Number As Double
                 If Value Is Nothing OrElse "".Equals(Value) Then
                     mSheet.Values.Remove(Key)
+                ElseIf TypeOf Value Is String AndAlso CStr(Value).StartsWith("'") Then
+                    mSheet.Values(Key) = CStr(Value).Substring(1)
+                ElseIf TypeOf Value Is String AndAlso Double.TryParse(CStr(Value), Number) Then
+                    mSheet.Values(Key) = Number
                 Else
                     mSheet.Values(Key) = Value
                 End If
