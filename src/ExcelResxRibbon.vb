@@ -17,7 +17,7 @@ Dim mRegExNeutralResx As New Regex("^(?<basename>[^\.]*)\.resx$", RegexOptions.I
 ''' The base name is greedy and the culture allows only letters and hyphens. For example,
 ''' "Strings.de-DE.resx" gives basename "Strings" and culture "de-DE".
 ''' </summary>
-Dim mRegExResFile As New Regex("(?<basename>.*)\.(?<culture>[a-z\-]*)\.resx", RegexOptions.IgnoreCase)
+Dim mRegExResFile As New Regex("(?<basename>.*)\.(?<culture>[a-z\-]*)\.resx$", RegexOptions.IgnoreCase)
 
     Private Sub ExcelResxRibbon_Load(ByVal sender As System.Object, ByVal e As Microsoft.Office.Tools.Ribbon.RibbonUIEventArgs) Handles MyClass.Load
 
@@ -172,31 +172,34 @@ Dim mRegExResFile As New Regex("(?<basename>.*)\.(?<culture>[a-z\-]*)\.resx", Re
     ''' takes a column even if it has no string entries.
     ''' </summary>
     Private Sub ReadSingleResxFileIntoWorksheet(ByVal FileName As String, ByVal ResxSheet As Excel.Worksheet, ByVal Caption As String, ByVal LineMap As Dictionary(Of String, Integer), ByRef NextFreeCol As Integer, ByRef NextFreeRow As Integer)
-        Dim Reader As IResourceReader = New ResXResourceReader(FileName)
-        Dim ColNr As Integer
-        If Reader IsNot Nothing Then
-            ColNr = NextFreeCol
-            NextFreeCol += 1
-            ResxSheet.Cells(1, ColNr) = Caption
-            For Each ResEntry As DictionaryEntry In Reader
-                Dim RowNr As Integer
-                ' Only string values are loaded. Other resources, such as images, never reach the
-                ' sheet and are not written back on save.
-                If (ResEntry.Value IsNot Nothing) AndAlso (TypeOf ResEntry.Value Is String) Then
-                    Dim ResKey As String = CType(ResEntry.Key, String)
-                    If LineMap.ContainsKey(ResKey) Then
-                        RowNr = LineMap(ResKey)
-                    Else
-                        RowNr = NextFreeRow
-                        NextFreeRow += 1
-                        LineMap.Add(ResKey, RowNr)
-                        ' A key is written to column 1 only when it is first seen.
-                        ResxSheet.Cells(RowNr, 1) = ResKey
+        Using Reader As IResourceReader = New ResXResourceReader(FileName)
+            Dim ColNr As Integer
+            If Reader IsNot Nothing Then
+                ColNr = NextFreeCol
+                NextFreeCol += 1
+                ResxSheet.Cells(1, ColNr) = Caption
+                For Each ResEntry As DictionaryEntry In Reader
+                    Dim RowNr As Integer
+                    ' Only string values are loaded. Other resources, such as images, never reach the
+                    ' sheet and are not written back on save.
+                    If (ResEntry.Value IsNot Nothing) AndAlso (TypeOf ResEntry.Value Is String) Then
+                        Dim ResKey As String = CType(ResEntry.Key, String)
+                        If LineMap.ContainsKey(ResKey) Then
+                            RowNr = LineMap(ResKey)
+                        Else
+                            RowNr = NextFreeRow
+                            NextFreeRow += 1
+                            LineMap.Add(ResKey, RowNr)
+                            ' A key is written to column 1 only when it is first seen. The leading
+                            ' apostrophe keeps keys and values as text, so Excel does not turn "007"
+                            ' into the number 7.
+                            ResxSheet.Cells(RowNr, 1) = "'" & ResKey
+                        End If
+                        ResxSheet.Cells(RowNr, ColNr) = "'" & ResEntry.Value
                     End If
-                    ResxSheet.Cells(RowNr, ColNr) = ResEntry.Value
-                End If
-            Next
-        End If
+                Next
+            End If
+        End Using
     End Sub
 
     Private Sub SaveResxAllCulturesCurrentWorksheet(ByVal FileName As String)

@@ -67,7 +67,7 @@ Public Class ExcelResxTests
         Dim Folder As String = NewFolder()
         Dim Workbook = StartExcel().Application.ActiveWorkbook
         WriteResx(Path.Combine(Folder, "Strings.resx"), "Hello", "Hello", "Count", 5, "Bye", "Bye", "Yes", "Yes")
-        WriteResx(Path.Combine(Folder, "Strings.de.resx"), "Bye", "Tschuess", "Extra", "Nur", "Hello", "Hallo")
+        WriteResx(Path.Combine(Folder, "Strings.de.resx"), "Bye", "Tschuess", "0815", "007", "Hello", "Hallo")
         WriteResx(Path.Combine(Folder, "Strings.fr.resx"), "Yes", "Oui")
         WriteResx(Path.Combine(Folder, "Other.resx"), "Other", "Other")
 
@@ -78,10 +78,11 @@ Public Class ExcelResxTests
         Assert.Equal({"Sheet1", "Strings"}, Workbook.Sheets.Select(Function(Added) Added.Name))
         Dim Sheet = Workbook.Sheets(1)
         Dim Column = Function(Col As Integer) String.Join("|", Enumerable.Range(1, 6).Select(Function(Row) Sheet.Cells(Row, Col).Text))
-        Assert.Equal("|Hello|Bye|Yes|Extra|", Column(1))
+        ' A key or value that reads as a number stays text.
+        Assert.Equal("|Hello|Bye|Yes|0815|", Column(1))
         Assert.Equal("Neutral|Hello|Bye|Yes||", Column(2))
         ' The culture files come in the folder's order.
-        Assert.Equal({"|||||", "de|Hallo|Tschuess||Nur|", "fr|||Oui||"}, Enumerable.Range(3, 3).Select(Column).OrderBy(Function(Text) Text))
+        Assert.Equal({"|||||", "de|Hallo|Tschuess||007|", "fr|||Oui||"}, Enumerable.Range(3, 3).Select(Column).OrderBy(Function(Text) Text))
     End Sub
 
     <Fact>
