@@ -147,11 +147,11 @@ Dim mRegExResFile As New Regex("(?<basename>.*)\.(?<culture>[a-z\-]*)\.resx$", R
             ' Only this folder is searched, not subfolders.
             FileList = Directory.GetFiles(ResxPath)
             For Each SingleResxFileName As String In FileList
-                Dim File As String = Path.GetFileName(SingleResxFileName)
+                Dim SingleResxFile As String = Path.GetFileName(SingleResxFileName)
                 Dim Culture As String
                 Dim CultureGroup As Group
 
-                Match = mRegExResFile.Match(File)
+                Match = mRegExResFile.Match(SingleResxFile)
                 If Match.Success Then
                     Group = Match.Groups("basename")
                     ' Files in the folder with another base name are skipped.
@@ -237,13 +237,13 @@ Dim mRegExResFile As New Regex("(?<basename>.*)\.(?<culture>[a-z\-]*)\.resx$", R
             ' Each column from 2 up to the last used one becomes its own file. The saved name only
             ' supplies the folder and base name, and any culture part of it is dropped.
             For Col As Integer = 2 To LastCol
-                SaveSingleResxFileIntoWorksheet(ResxPath, BaseName, ResxSheet, Col)
+                SaveSingleResxFileFromWorksheet(ResxPath, BaseName, ResxSheet, Col)
             Next
 
         End If
     End Sub
 
-    Private Sub SaveSingleResxFileIntoWorksheet(ByVal ResxPath As String, ByVal BaseName As String, ByVal ResxSheet As Excel.Worksheet, ByVal Col As Integer)
+    Private Sub SaveSingleResxFileFromWorksheet(ByVal ResxPath As String, ByVal BaseName As String, ByVal ResxSheet As Excel.Worksheet, ByVal Col As Integer)
         Dim Caption As String = ResxSheet.Cells(1, Col).Text
         Dim LastRowNr As Integer = LastRow(ResxSheet)
         Dim SingleResxFileName As String
