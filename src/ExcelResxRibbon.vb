@@ -208,20 +208,16 @@ Dim mRegExResFile As New Regex("(?<basename>.*)\.(?<culture>[a-z\-]*)\.resx$", R
         Dim Match As Match
         Dim Group As Group
         Dim BaseName As String = Nothing
-        Dim NeutralResxFileName As String = Nothing
-        Dim LineMap As New Dictionary(Of String, Integer)
 
         Match = mRegExNeutralResx.Match(ResxFile)
         If Match.Success Then
             Group = Match.Groups("basename")
             BaseName = Group.Value
-            NeutralResxFileName = FileName
         Else
             Match = mRegExResFile.Match(ResxFile)
             If Match.Success Then
                 Group = Match.Groups("basename")
                 BaseName = Group.Value
-                NeutralResxFileName = String.Format("{0}\{1}.resx", ResxPath, BaseName)
             Else
                 MessageBox.Show("This is not a resx file", "ExcelResx", MessageBoxButtons.OK, MessageBoxIcon.Warning)
             End If
