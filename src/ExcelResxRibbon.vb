@@ -27,14 +27,12 @@ Dim mRegExResFile As New Regex("(?<basename>.*)\.(?<culture>[a-z\-]*)\.resx$", R
         Try
             Dim openFileDialog As New OpenFileDialog
             Dim sFileName As String = Nothing
-            Dim Result As DialogResult
 
             With openFileDialog
                 .DefaultExt = "resx"
                 .Filter = "ResX resource files (*.resx)|*.resx|All Files (*.*)|*.*"
                 .CheckFileExists = True
-                Result = .ShowDialog()
-                If Result = Windows.Forms.DialogResult.OK Then
+                If .ShowDialog() = Windows.Forms.DialogResult.OK Then
                     sFileName = .FileName
                 End If
             End With
@@ -60,13 +58,11 @@ Dim mRegExResFile As New Regex("(?<basename>.*)\.(?<culture>[a-z\-]*)\.resx$", R
         Try
             Dim saveFileDialog As New SaveFileDialog
             Dim sFileName As String = Nothing
-            Dim Result As DialogResult
 
             With saveFileDialog
                 .DefaultExt = "resx"
                 .Filter = "ResX resource files (*.resx)|*.resx|All Files (*.*)|*.*"
-                Result = .ShowDialog()
-                If Result = Windows.Forms.DialogResult.OK Then
+                If .ShowDialog() = Windows.Forms.DialogResult.OK Then
                     sFileName = .FileName
                 End If
             End With
