@@ -8,16 +8,16 @@ Imports Excel = Microsoft.Office.Interop.Excel
 
 Partial Public Class ExcelResxRibbon
 
-''' <summary>
-''' The base name may not contain a dot, so "Strings.resx" matches here but "Strings.de.resx" does
-''' not and falls through to the culture pattern.
-''' </summary>
-Dim mRegExNeutralResx As New Regex("^(?<basename>[^\.]*)\.resx$", RegexOptions.IgnoreCase)
-''' <summary>
-''' The base name is greedy and the culture allows only letters and hyphens. For example,
-''' "Strings.de-DE.resx" gives basename "Strings" and culture "de-DE".
-''' </summary>
-Dim mRegExResFile As New Regex("(?<basename>.*)\.(?<culture>[a-z\-]*)\.resx$", RegexOptions.IgnoreCase)
+    ''' <summary>
+    ''' The base name may not contain a dot, so "Strings.resx" matches here but "Strings.de.resx" does
+    ''' not and falls through to the culture pattern.
+    ''' </summary>
+    Dim mRegExNeutralResx As New Regex("^(?<basename>[^\.]*)\.resx$", RegexOptions.IgnoreCase)
+    ''' <summary>
+    ''' The base name is greedy and the culture allows only letters and hyphens. For example,
+    ''' "Strings.de-DE.resx" gives basename "Strings" and culture "de-DE".
+    ''' </summary>
+    Dim mRegExResFile As New Regex("(?<basename>.*)\.(?<culture>[a-z\-]*)\.resx$", RegexOptions.IgnoreCase)
 
     Private Sub ExcelResxRibbon_Load(ByVal sender As System.Object, ByVal e As Microsoft.Office.Tools.Ribbon.RibbonUIEventArgs) Handles MyClass.Load
 
