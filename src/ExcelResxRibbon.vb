@@ -17,7 +17,7 @@ Partial Public Class ExcelResxRibbon
     ''' The base name is greedy and the culture allows only letters and hyphens. For example,
     ''' "Strings.de-DE.resx" gives basename "Strings" and culture "de-DE".
     ''' </summary>
-    Dim mRegExResFile As New Regex("(?<basename>.*)\.(?<culture>[a-z\-]*)\.resx$", RegexOptions.IgnoreCase)
+    Dim mRegExCultureResx As New Regex("(?<basename>.*)\.(?<culture>[a-z\-]*)\.resx$", RegexOptions.IgnoreCase)
 
     Private Sub ExcelResxRibbon_Load(ByVal sender As System.Object, ByVal e As Microsoft.Office.Tools.Ribbon.RibbonUIEventArgs) Handles MyClass.Load
 
@@ -99,7 +99,7 @@ Partial Public Class ExcelResxRibbon
             BaseName = Group.Value
             NeutralResxFileName = FileName
         Else
-            Match = mRegExResFile.Match(ResxFile)
+            Match = mRegExCultureResx.Match(ResxFile)
             If Match.Success Then
                 Group = Match.Groups("basename")
                 BaseName = Group.Value
@@ -147,7 +147,7 @@ Partial Public Class ExcelResxRibbon
                 Dim Culture As String
                 Dim CultureGroup As Group
 
-                Match = mRegExResFile.Match(SingleResxFile)
+                Match = mRegExCultureResx.Match(SingleResxFile)
                 If Match.Success Then
                     Group = Match.Groups("basename")
                     ' Files in the folder with another base name are skipped.
@@ -210,7 +210,7 @@ Partial Public Class ExcelResxRibbon
             Group = Match.Groups("basename")
             BaseName = Group.Value
         Else
-            Match = mRegExResFile.Match(ResxFile)
+            Match = mRegExCultureResx.Match(ResxFile)
             If Match.Success Then
                 Group = Match.Groups("basename")
                 BaseName = Group.Value
