@@ -1,7 +1,7 @@
 Imports ExcelResx
 
 ''' <summary>
-''' The jobs run as the Excel window (stubs/) starts the add-in, without showing the window. The
+''' The add-in runs as the Excel window (stubs/) starts it, without showing the window. The
 ''' open and save routines are reached by reflection, past their file dialogs.
 ''' </summary>
 Public Class ExcelResxTests
