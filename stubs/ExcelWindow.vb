@@ -2,8 +2,6 @@
 ' with a new workbook, loads the add-in named on the command line as Excel does, shows the
 ' add-in's ribbons and the active sheet's cells, and lets the user edit them and choose the sheet.
 
-Imports System.Reflection
-
 Public Class ExcelWindow
     Inherits Form
 

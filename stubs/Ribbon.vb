@@ -2,9 +2,6 @@
 ' of Excel that cannot run here. Only the members that the add-in calls; the Excel window
 ' (ExcelWindow.vb) loads the add-in, shows its ribbons, raises Load and clicks the buttons.
 
-Imports System.Collections.ObjectModel
-Imports System.ComponentModel
-
 Namespace Microsoft.Office.Tools
 
     ''' <summary>The base of the add-in class that Excel creates with its Application.</summary>

@@ -1,5 +1,3 @@
-Imports ExcelResx
-
 ''' <summary>
 ''' The add-in runs as the Excel window (stubs/) starts it, without showing the window. The
 ''' open and save routines are reached by reflection, past their file dialogs.
